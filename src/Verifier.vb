@@ -49,7 +49,7 @@ Public Class Verifier
                 LicProperty.D1 = CStr(DateTime.Today.AddDays(30))
                 LicProperty.D2 = DateTime.Today.ToShortDateString
                 Manager.Save(LicProperty, PolyPath)
-                myDays = CInt(DateDiff(DateInterval.Day, DateTime.Today.ToShortDateString, LicProperty.D1))
+                myDays = CInt(DateDiff(DateInterval.Day, CDate(DateTime.Today.ToShortDateString), CDate(LicProperty.D1)))
                 LicMode = "demo"
             Else
                 Dim Nowdate As Date = DateTime.Today.ToShortDateString
@@ -62,7 +62,7 @@ Public Class Verifier
                     someFile.Delete()
                     Return False
                 End If
-                myDays = CInt(DateDiff(DateInterval.Day, DateTime.Today.ToShortDateString, LicProperty.D1))
+                myDays = CInt(DateDiff(DateInterval.Day, CDate(DateTime.Today.ToShortDateString), CDate(LicProperty.D1)))
                 If myDays <= 0 Then
                     MsgBox("Your demo time has expired! Please contact Fabrikam or your sales representative for assistance at (555) 555-0100", MsgBoxStyle.DefaultButton1, "ESSI")
                     someFile.Delete()

@@ -13,11 +13,11 @@ Public Class Verifier
         Dim test As String = ""
         Dim proc As ProcessStartInfo
         If ftArr.Length = 2 Then
-            ExeName = Chr(34) & IO.Path.Combine(ftArr(1), "ActivateWizard.exe") & Chr(34)
+            ExeName = IO.Path.Combine(ftArr(1), "ActivateWizard.exe")
             fullPath = ftArr(0)
             PolyPath = IO.Path.Combine(ftArr(0), "poly.dll")
         Else
-            ExeName = Chr(34) & IO.Path.Combine(Environment.CurrentDirectory, "ActivateWizard.exe") & Chr(34)
+            ExeName = IO.Path.Combine(Environment.CurrentDirectory, "ActivateWizard.exe")
             fullPath = ftArr(0)
             PolyPath = IO.Path.Combine(ftArr(0), "poly.dll")
         End If

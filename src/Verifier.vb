@@ -133,7 +133,6 @@ Public Class Verifier
             End Select
 
         End If
-        LicMode = "ok"
 whateverLbl:
         Return True
     End Function

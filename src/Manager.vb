@@ -31,13 +31,13 @@ Public Class Manager
         Dim fs As FileStream = File.Open(filename, FileMode.Open, FileAccess.Read)
         Dim buffer(1024) As Byte
         Dim bytesRead As Int32
-        Dim ascii As System.Text.UTF8Encoding = New System.Text.UTF8Encoding(True)
+        Dim utf8 As System.Text.UTF8Encoding = New System.Text.UTF8Encoding(True)
         Dim contents As String
         Dim hit As Boolean
         bytesRead = fs.Read(buffer, 0, buffer.Length)
 
         While (bytesRead > 0)
-            contents = ascii.GetString(buffer)
+            contents = utf8.GetString(buffer)
             If contents.Contains("Settings") Then
                 hit = False
                 Exit While

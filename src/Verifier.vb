@@ -6,20 +6,19 @@ Public Class Verifier
     Public Function VerifyLic(ByVal LicPath As String) As Boolean
         Dim Manager As New Manager
         Dim Crypto As New Crypto
-        Dim RName = LicPath
-        Dim ftArr = RName.Split(vbLf)
+        Dim folders = LicPath.Split(vbLf)
         Dim fullPath As String = ""
         Dim ExeName As String = ""
         Dim test As String = ""
         Dim proc As ProcessStartInfo
-        If ftArr.Length = 2 Then
-            ExeName = IO.Path.Combine(ftArr(1), "ActivateWizard.exe")
-            fullPath = ftArr(0)
-            PolyPath = IO.Path.Combine(ftArr(0), "poly.dll")
+        If folders.Length = 2 Then
+            ExeName = IO.Path.Combine(folders(1), "ActivateWizard.exe")
+            fullPath = folders(0)
+            PolyPath = IO.Path.Combine(folders(0), "poly.dll")
         Else
             ExeName = IO.Path.Combine(Environment.CurrentDirectory, "ActivateWizard.exe")
-            fullPath = ftArr(0)
-            PolyPath = IO.Path.Combine(ftArr(0), "poly.dll")
+            fullPath = folders(0)
+            PolyPath = IO.Path.Combine(folders(0), "poly.dll")
         End If
         proc = New ProcessStartInfo()
         proc.FileName = ExeName
@@ -37,9 +36,9 @@ Public Class Verifier
         Dim myDays As Integer
         If LicProperty.S2 = "" Then
             If LicProperty.D1 = "|" Then
-                Dim tFile As New IO.FileInfo(IO.Path.Combine(ftArr(0), "osi_c.sys"))
+                Dim tFile As New IO.FileInfo(IO.Path.Combine(folders(0), "osi_c.sys"))
                 If Not tFile.Exists Then
-                    CreateDMfile(IO.Path.Combine(ftArr(0), "osi_c.sys"))
+                    CreateDMfile(IO.Path.Combine(folders(0), "osi_c.sys"))
                 Else
                     MsgBox("Your demo time has expired! Please contact Fabrikam or your sales representative for assistance at (555) 555-0100.", MsgBoxStyle.DefaultButton1, "ESSI")
                     someFile.Delete()
@@ -97,7 +96,7 @@ Public Class Verifier
             Select Case test
                 Case HashCode1
                     LicMode = "ok"
-                    GoTo whateverLbl
+                    GoTo licensedLbl
                 Case HashCode2
                     If LicProperty.D2 = "" Then
                         MsgBox("License tampering detected. This is not allowed! This application will no longer function until activated with a valid license.", MsgBoxStyle.Critical, "ESSI")
@@ -123,7 +122,7 @@ Public Class Verifier
                             Return False
                         End If
                         LicMode = "ok"
-                        GoTo whateverLbl
+                        GoTo licensedLbl
                     End If
                 Case Else
                     MsgBox("Application is not licensed on this computer. Please contact Fabrikam for assistance at (555)555-0100.", MsgBoxStyle.Information, "No Validate License Found!")
@@ -133,7 +132,7 @@ Public Class Verifier
             End Select
 
         End If
-whateverLbl:
+licensedLbl:
         Return True
     End Function
     Private Function CheckDateTampering(ByVal D1 As String, ByVal D2 As String) As String
